@@ -21,7 +21,7 @@ Public Class RulesTests
     End Sub
 
     <Theory>
-    <InlineData("R1", "ANA", "00000000")>
+    <InlineData("R1", "ANA", "00000000")> ' An empty account and postal code are not flagged either.
     <InlineData(" ", "ANA", "10000000")>
     <InlineData("R1", "", "01000000")>
     Public Sub ReferenceAndNameMustBeFilled(refe As String, nomb As String, expected As String)
@@ -29,7 +29,6 @@ Public Class RulesTests
     End Sub
 
     <Theory>
-    <InlineData("", "00000000")>
     <InlineData("21000418450200051332", "00000000")>
     <InlineData("2100041845020005133", "00100000")>
     <InlineData("2100041845020005133A", "00100000")>
@@ -41,7 +40,6 @@ Public Class RulesTests
     End Sub
 
     <Theory>
-    <InlineData("", "00000000")>
     <InlineData("01001", "00000000")>
     <InlineData("52001", "00000000")>
     <InlineData("28O13", "00000001")>
