@@ -71,11 +71,9 @@ Namespace Global.System.Data.OleDb
         End Function
     End Class
 
+    ' frmEntrada only reads, so the builder has no commands to make.
     Public Class OleDbCommandBuilder
-        Private ReadOnly dataAdapter As OleDbDataAdapter
-
         Public Sub New(ByVal adapter As OleDbDataAdapter)
-            dataAdapter = adapter
         End Sub
     End Class
 End Namespace
