@@ -13,14 +13,30 @@ Namespace Global.System.Data.OleDb
             DataSource = CStr(builder("Data Source"))
         End Sub
 
+        ' Like the provider, fails when the file is missing or is not a Jet database.
         Public Sub Open()
-            If Not IO.File.Exists(DataSource) Then
-                Throw New IO.FileNotFoundException("No se encuentra la base de datos " & DataSource, DataSource)
-            End If
+            RunMdbTool("mdb-ver", DataSource)
         End Sub
 
         Public Sub Close()
         End Sub
+
+        ' Runs an mdbtools program on the quoted arguments and returns its output; throws with its
+        ' messages when it fails.
+        Friend Shared Function RunMdbTool(ByVal program As String, ByVal ParamArray arguments As String()) As String
+            Dim info As New ProcessStartInfo(program, String.Join(" ", Array.ConvertAll(arguments, Function(a) """" & a & """")))
+            info.UseShellExecute = False
+            info.RedirectStandardOutput = True
+            info.RedirectStandardError = True
+            info.StandardOutputEncoding = Text.Encoding.UTF8
+            Using tool As Process = Process.Start(info)
+                Dim output As String = tool.StandardOutput.ReadToEnd()
+                Dim errors As String = tool.StandardError.ReadToEnd()
+                tool.WaitForExit()
+                If tool.ExitCode <> 0 Then Throw New InvalidOperationException(program & ": " & errors & output)
+                Return output
+            End Using
+        End Function
     End Class
 
     Public Class OleDbDataAdapter
@@ -37,18 +53,7 @@ Namespace Global.System.Data.OleDb
         ' file's columns in their order and DBNull for an empty field. Returns the number of rows.
         Public Function Fill(ByVal dataSet As DataSet, ByVal srcTable As String) As Integer
             Dim tableName As String = Text.RegularExpressions.Regex.Match(selectCommandText, "FROM\s+\[(.+)\]\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase).Groups(1).Value
-            Dim info As New ProcessStartInfo("mdb-export", """" & connection.DataSource & """ """ & tableName & """")
-            info.UseShellExecute = False
-            info.RedirectStandardOutput = True
-            info.RedirectStandardError = True
-            info.StandardOutputEncoding = Text.Encoding.UTF8
-            Dim csv, errors As String
-            Using export As Process = Process.Start(info)
-                csv = export.StandardOutput.ReadToEnd()
-                errors = export.StandardError.ReadToEnd()
-                export.WaitForExit()
-                If export.ExitCode <> 0 Then Throw New InvalidOperationException("mdb-export: " & errors & csv)
-            End Using
+            Dim csv As String = OleDbConnection.RunMdbTool("mdb-export", connection.DataSource, tableName)
 
             Dim table As New DataTable(srcTable)
             Using parser As New FileIO.TextFieldParser(New IO.StringReader(csv))
