@@ -53,6 +53,8 @@ Namespace Global.System.Data.OleDb
         ' file's columns in their order and DBNull for an empty field. Returns the number of rows.
         Public Function Fill(ByVal dataSet As DataSet, ByVal srcTable As String) As Integer
             Dim tableName As String = Text.RegularExpressions.Regex.Match(selectCommandText, "FROM\s+\[(.+)\]\s*$", Text.RegularExpressions.RegexOptions.IgnoreCase).Groups(1).Value
+            ' As the provider's adapter does, it opens the connection first, which tells why a file fails.
+            connection.Open()
             Dim csv As String = OleDbConnection.RunMdbTool("mdb-export", connection.DataSource, tableName)
 
             Dim table As New DataTable(srcTable)
