@@ -37,10 +37,11 @@ Public Class frmEntrada
             ' The path is cut before its last three characters and a new extension added, so
             ' "C:\x.mdb" gives "C:\x.ldb", "C:\x.txt" and "C:\x.log". This assumes a three-letter
             ' extension.
-            siAbierta = Mid$(NombreBaseDatos, 1, Len(NombreBaseDatos) - 3) & "ldb"
             sFilOut = Mid$(NombreBaseDatos, 1, Len(NombreBaseDatos) - 3) & "txt"
             sFilLog = Mid$(NombreBaseDatos, 1, Len(NombreBaseDatos) - 3) & "log"
+            ' Set after connecting, so that ConectarBD finds the lock file of the database still open.
             ConectarBD()
+            siAbierta = Mid$(NombreBaseDatos, 1, Len(NombreBaseDatos) - 3) & "ldb"
             abrirTabla()
         End If
     End Sub
@@ -233,11 +234,10 @@ Public Class frmEntrada
         Dim conexion As New OleDbConnection(CadenaConexion)
         Try
             dbConnection = New OleDbConnection(CadenaConexion)
-
+            dbConnection.Open()
         Catch ex As Exception
             MessageBox.Show("Error al crear la conexión:" & vbCrLf & ex.Message)
         End Try
-        dbConnection.Open()
 
     End Sub
     Public Sub abrirTabla()
@@ -257,16 +257,26 @@ Public Class frmEntrada
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Dim elem As ListViewItem
+        ' FileOpen throws, and leaves Err unset, when it cannot open the file.
+        Dim errorAlAbrir As Boolean
         nCanOut = FreeFile()
-        FileOpen(nCanOut, sFilOut, OpenMode.Output)
-        If Err.Number <> 0 Then
+        Try
+            FileOpen(nCanOut, sFilOut, OpenMode.Output)
+        Catch ex As Exception
+            errorAlAbrir = True
+        End Try
+        If errorAlAbrir Then
             MsgBox("Error al abrir el fichero " & sFilOut)
             FileClose(nCanOut)
             Exit Sub
         Else
             nCanLog = FreeFile()
-            FileOpen(nCanLog, sFilLog, OpenMode.Output)
-            If Err.Number <> 0 Then
+            Try
+                FileOpen(nCanLog, sFilLog, OpenMode.Output)
+            Catch ex As Exception
+                errorAlAbrir = True
+            End Try
+            If errorAlAbrir Then
                 MsgBox("Error al abrir el fichero " & sFilLog)
                 FileClose(nCanOut)
                 Exit Sub

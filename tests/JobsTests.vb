@@ -18,13 +18,17 @@ Public Class JobsTests
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "..", "shared", "librados.mdb"), mdb)
         form.Show()
         closer.Start()
-        ' What Image1_Click sets once the dialog has given the file.
-        form.NombreBaseDatos = mdb
-        form.CadenaConexion = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & mdb & ";Persist Security Info=False;Jet OLEDB:Database Password=DATABASE_PASSWORD"
-        form.siAbierta = Path.ChangeExtension(mdb, "ldb")
-        form.sFilOut = Path.ChangeExtension(mdb, "txt")
-        form.sFilLog = Path.ChangeExtension(mdb, "log")
+        Choose(mdb)
+    End Sub
+
+    ' What Image1_Click does once the dialog has given the file.
+    Private Sub Choose(file As String)
+        form.NombreBaseDatos = file
+        form.CadenaConexion = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & file & ";Persist Security Info=False;Jet OLEDB:Database Password=DATABASE_PASSWORD"
+        form.sFilOut = Path.ChangeExtension(file, "txt")
+        form.sFilLog = Path.ChangeExtension(file, "log")
         form.ConectarBD()
+        form.siAbierta = Path.ChangeExtension(file, "ldb")
         form.abrirTabla()
     End Sub
 
@@ -56,8 +60,21 @@ Public Class JobsTests
     End Sub
 
     <Fact>
-    Public Sub ExportWritesValidRowsToTxtAndInvalidOnesWithReasonsToLog()
+    Public Sub OpeningAFileThatIsNotADatabaseReportsItAndKeepsTheList()
+        Dim notADatabase = Path.Combine(folder, "roto.mdb")
+        File.WriteAllText(notADatabase, "no es una base de datos")
+        Choose(notADatabase)
+        Assert.Equal(2, messagesClosed)
+        Assert.Equal(6, List.Items.Count)
+    End Sub
+
+    Private Sub Export()
         CType(form.Controls("Button1"), Button).PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub ExportWritesValidRowsToTxtAndInvalidOnesWithReasonsToLog()
+        Export()
         Assert.Equal(1, messagesClosed)
 
         Dim txt = File.ReadAllLines(form.sFilOut, Text.Encoding.Default)
@@ -73,6 +90,22 @@ Public Class JobsTests
         Assert.Equal({"R0003", "No existe NOMBRE LIBRADO", "R0004", "Datos de la CUENTA erroneos", "",
                       "No existe la REFERENCIA", "Datos del CODIGO POSTAL erroneos"},
                      log.Skip(2).Select(Function(l) If(l.Length = 735, l.Substring(0, 12).Trim(), l)))
+    End Sub
+
+    ' A folder in the place of the .txt or the .log keeps it from being opened.
+    <Theory>
+    <InlineData("txt")>
+    <InlineData("log")>
+    Public Sub ExportReportsAFileItCannotOpenAndCanBeRunAgain(extension As String)
+        Dim blocked = Path.ChangeExtension(mdb, extension)
+        Directory.CreateDirectory(blocked)
+        Export()
+        Assert.Equal(1, messagesClosed)
+
+        Directory.Delete(blocked)
+        Export()
+        Assert.Equal(2, messagesClosed)
+        Assert.Equal(5, File.ReadAllLines(form.sFilOut).Length)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
