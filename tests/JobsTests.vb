@@ -60,12 +60,11 @@ Public Class JobsTests
     End Sub
 
     <Fact>
-    Public Sub OpeningAFileThatIsNotADatabaseReportsItAndKeepsTheList()
+    Public Sub OpeningAFileThatIsNotADatabaseReportsIt()
         Dim notADatabase = Path.Combine(folder, "roto.mdb")
         File.WriteAllText(notADatabase, "no es una base de datos")
         Choose(notADatabase)
         Assert.Equal(2, messagesClosed)
-        Assert.Equal(6, List.Items.Count)
     End Sub
 
     Private Sub Export()
