@@ -1,6 +1,6 @@
 ' Stand-in for the Jet OLE DB provider (Microsoft.Jet.OLEDB.4.0), which Mono does not have: its
 ' System.Data.OleDb is not implemented. It is compiled only when not building on Windows, and it
-' hands the reading of the .mdb file to Debian's mdbtools (mdb-export). It holds only the members
+' hands the work on the .mdb file to Debian's mdbtools (mdb-ver, mdb-export). It holds only the members
 ' that frmEntrada calls; on Windows the real provider serves.
 Namespace Global.System.Data.OleDb
 
