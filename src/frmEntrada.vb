@@ -231,7 +231,6 @@ Public Class frmEntrada
             dbConnection.Close()
         End If
 
-        Dim conexion As New OleDbConnection(CadenaConexion)
         Try
             dbConnection = New OleDbConnection(CadenaConexion)
             dbConnection.Open()
