@@ -243,7 +243,7 @@ Public Class frmEntrada
 
         dbDataSet = New DataSet()
         dbDataAdapter = New OleDbDataAdapter(sSel0 & NombreTabla, dbConnection)
-        Dim GetCustOrdCmd As OleDbCommandBuilder = New OleDbCommandBuilder(dbDataAdapter)
+        Dim constructorComandos As OleDbCommandBuilder = New OleDbCommandBuilder(dbDataAdapter)
         dbDataAdapter.MissingSchemaAction = MissingSchemaAction.AddWithKey
         Try
             dbDataAdapter.Fill(dbDataSet, NombreTabla)
