@@ -281,8 +281,6 @@ Public Class frmEntrada
                 Exit Sub
             Else
 
-                Dim itemcollection As ListView.ListViewItemCollection
-                itemcollection = Me.ListView1.Items
                 sLinOut = "Referencia   Nombre del Cliente                       Titular de la cuenta                     Entidad Oficina DC Cuenta de adeudo Domicilio del titular                    Localidad del titular                    Codigo Postal  Nombre del contacto                      Email                                                                                                                                                                                Teléfono        Teléfono móvil  Nombre del segundo contacto              Email                                                                                                                                                                                Teléfono        Teléfono móvil "
                 PrintLine(nCanOut, sLinOut)
                 PrintLine(nCanLog, sLinOut)
@@ -290,7 +288,7 @@ Public Class frmEntrada
                 PrintLine(nCanOut, sLinOut)
                 PrintLine(nCanLog, sLinOut)
                 Try
-                    For Each elem In itemcollection
+                    For Each elem In Me.ListView1.Items
                         ' Adding spaces and then cutting to the field width pads short values and
                         ' truncates long ones. Names longer than 40 characters are cut.
                         refe = Mid$(Trim(elem.SubItems(2).Text) & Space(50), 1, 12)
